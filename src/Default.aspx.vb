@@ -40,6 +40,8 @@ Partial Public Class _Default
             ByVal e As System.Web.UI.WebControls.DetailsViewInsertedEventArgs) _
         Handles DetailsView1.ItemInserted
         DropDownList1.DataBind()
+        ' The data source may ignore the flag that SqlDataSource1_Inserted1 sets; this keeps the error page away.
+        e.ExceptionHandled = e.Exception IsNot Nothing
     End Sub
 
     Private Sub DetailsView1_ItemUpdated(ByVal sender As Object, _
@@ -67,17 +69,18 @@ Partial Public Class _Default
     ''' is the update event arguments.
     ''' </summary>
     Sub errorCheck(ByVal e As Object)
-        If e.NewValues("BedType") Is Nothing Then
+        If e.NewValues("BedType") = "" Then
             errorMessageLabel.Text = "You must enter a bed type"
+            errorMessageLabel.Visible = True
             ' Cancelling here stops the data source from running the update at all.
             e.Cancel = True
-            If e.NewValues("BedCode") Is Nothing Then
+            If e.NewValues("BedCode") = "" Then
                 errorMessageLabel.Text = "You must enter a bed code"
                 e.Cancel = True
-                If e.NewValues("WeekendRate") Is Nothing Then
+                If e.NewValues("WeekendRate") = "" Then
                     errorMessageLabel.Text = "You must enter a bed code"
                     e.Cancel = True
-                    If e.NewValues("BedCode") Is Nothing Then
+                    If e.NewValues("BedCode") = "" Then
                         errorMessageLabel.Text = "You must enter a bed code"
                         e.Cancel = True
                     End If

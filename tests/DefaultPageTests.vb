@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Drives the running page (./start.sh serves it at http://127.0.0.1:8080/) as a browser does: each
 ''' postback sends the form's fields back with the target and argument of the link or list used.
-''' The sample rows are D, K, Q, S and T.
+''' The sample rows are D, K, Q, S and T; records of the tests' own have codes that start with Z.
 ''' </summary>
 Public Class DefaultPageTests
     Private ReadOnly client As New HttpClient With {.BaseAddress = New Uri("http://127.0.0.1:8080/")}
@@ -53,6 +53,11 @@ Public Class DefaultPageTests
         PostBack("DropDownList1", "", code, {})
     End Sub
 
+    Private Sub Insert(ParamArray texts As String())
+        Click("New")
+        Click("Insert", texts)
+    End Sub
+
     Private Function Codes() As String()
         Return Regex.Matches(page, "<option (?:selected=""selected"" )?value=""([^""]*)""").Select(Function(m) m.Groups(1).Value).ToArray()
     End Function
@@ -66,6 +71,10 @@ Public Class DefaultPageTests
     ' The code, bed type and weekend rate that the details view shows.
     Private Function Record() As String()
         Return Regex.Matches(page, "<tr>\s*<td>[^<]*</td><td>([^<]*)</td>").Select(Function(m) m.Groups(1).Value).ToArray()
+    End Function
+
+    Private Function Message() As String
+        Return Regex.Match(page, "<span id=""errorMessageLabel""[^>]*>([^<]*)</span>").Groups(1).Value
     End Function
 
     <Fact>
@@ -85,5 +94,66 @@ Public Class DefaultPageTests
         Click("4")
         Assert.Equal("S", Record()(0))
         Assert.Equal("S", SelectedCode())
+    End Sub
+
+    <Fact>
+    Public Sub UpdateStoresTheNewValuesAndRenamesTheListItem()
+        Insert("ZU", "Zed", "10.00")
+        Choose("ZU")
+        Click("Edit")
+        Click("Update", "ZV", "Zed double", "12.50")
+        Assert.Equal({"ZV", "Zed double", "12.50"}, Record())
+        Assert.Contains("<option value=""ZV"">Zed double</option>", page)
+        Assert.DoesNotContain("ZU", Codes())
+        Click("Delete")
+    End Sub
+
+    <Fact>
+    Public Sub EmptiedBedTypeCancelsTheUpdateEvenAfterASuccessfulOne()
+        Insert("ZC", "Zed", "10.00")
+        Choose("ZC")
+        Click("Edit")
+        Click("Update", "ZC", "Zed", "11.00")
+        Click("Edit")
+        Click("Update", "ZC", "", "12.00")
+        Assert.Equal("You must enter a bed type", Message())
+        Open()
+        Choose("ZC")
+        Assert.Equal({"ZC", "Zed", "11.00"}, Record())
+        Click("Delete")
+    End Sub
+
+    <Fact>
+    Public Sub UpdateRefusedByTheDatabaseShowsItsMessage()
+        Click("Edit")
+        Click("Update", "K", "Double", "89.00")
+        Assert.StartsWith("The following error occured: ", Message())
+        Open()
+        Assert.Equal({"D", "Double", "89.00"}, Record())
+    End Sub
+
+    <Fact>
+    Public Sub InsertAddsTheRecordToTheList()
+        Insert("ZI", "Zed", "10.00")
+        Assert.Contains("ZI", Codes())
+        Choose("ZI")
+        Assert.Equal({"ZI", "Zed", "10.00"}, Record())
+        Click("Delete")
+    End Sub
+
+    <Fact>
+    Public Sub InsertRefusedByTheDatabaseShowsItsMessage()
+        Insert("D", "Zed", "10.00")
+        Assert.StartsWith("The following error occured: ", Message())
+        Assert.Equal({"D", "K", "Q", "S", "T"}, Codes())
+    End Sub
+
+    <Fact>
+    Public Sub DeleteRemovesTheShownRecord()
+        Insert("ZD", "Zed", "10.00")
+        Choose("ZD")
+        Click("Delete")
+        Assert.Equal({"D", "K", "Q", "S", "T"}, Codes())
+        Assert.NotEqual("ZD", Record()(0))
     End Sub
 End Class
