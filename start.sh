@@ -19,6 +19,7 @@ dotnet build src -nologo -v q
 running='fastcgi-mono-server4|nginx -c /tmp/bedtypes-nginx.conf'
 pkill -f "$running" || true
 while pgrep -f "$running" >/dev/null; do sleep 0.5; done
+rm -f /tmp/bedtypes-fastcgi.sock
 cat > /tmp/bedtypes-nginx.conf <<CONF
 pid /tmp/bedtypes-nginx.pid;
 error_log /tmp/bedtypes-nginx.log;
@@ -33,12 +34,13 @@ http {
             include /etc/nginx/fastcgi_params;
             fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
             fastcgi_param PATH_INFO "";
-            fastcgi_pass 127.0.0.1:9000;
+            fastcgi_pass unix:/tmp/bedtypes-fastcgi.sock;
         }
     }
 }
 CONF
-setsid fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=tcp:127.0.0.1:9000 >/tmp/bedtypes-fastcgi.log 2>&1 < /dev/null &
+umask 0  # nginx's workers write to the server's socket
+setsid fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=unix:/tmp/bedtypes-fastcgi.sock >/tmp/bedtypes-fastcgi.log 2>&1 < /dev/null &
 nginx -c /tmp/bedtypes-nginx.conf
 for i in $(seq 120); do
     curl -sf -o /dev/null http://127.0.0.1:8080/ && { echo "Serving http://127.0.0.1:8080/"; exit 0; }
