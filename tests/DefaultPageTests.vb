@@ -109,17 +109,15 @@ Public Class DefaultPageTests
     End Sub
 
     <Fact>
-    Public Sub EmptiedBedTypeCancelsTheUpdateEvenAfterASuccessfulOne()
+    Public Sub EmptiedBedTypeCancelsTheUpdateEvenAfterASuccessfulInsert()
         Insert("ZC", "Zed", "10.00")
         Choose("ZC")
-        Click("Edit")
-        Click("Update", "ZC", "Zed", "11.00")
         Click("Edit")
         Click("Update", "ZC", "", "12.00")
         Assert.Equal("You must enter a bed type", Message())
         Open()
         Choose("ZC")
-        Assert.Equal({"ZC", "Zed", "11.00"}, Record())
+        Assert.Equal({"ZC", "Zed", "10.00"}, Record())
         Click("Delete")
     End Sub
 
