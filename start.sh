@@ -7,7 +7,8 @@ if ! dpkg -s postgresql mono-fastcgi-server4 mono-mcs nginx-light >/dev/null 2>&
     apt-get update -qq
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq postgresql mono-fastcgi-server4 mono-mcs nginx-light
 fi
-pg_ctlcluster 15 main start 2>/dev/null || true
+# A killed server leaves its socket's lock file, and a live process that got its PID stops the next start.
+pg_lsclusters -h 15 main | grep -q online || { rm -f /var/run/postgresql/.s.PGSQL.5432.lock; pg_ctlcluster 15 main start; }
 db() { su postgres -c "psql -q -v ON_ERROR_STOP=1 $*"; }
 db "-tAc \"SELECT 1 FROM pg_roles WHERE rolname = 'beds'\"" | grep -q 1 ||
     db "-c \"CREATE ROLE beds LOGIN PASSWORD 'beds'\""
