@@ -74,18 +74,20 @@ Partial Public Class _Default
             errorMessageLabel.Visible = True
             ' Cancelling here stops the data source from running the update at all.
             e.Cancel = True
-            If e.NewValues("BedCode") = "" Then
-                errorMessageLabel.Text = "You must enter a bed code"
-                e.Cancel = True
-                If e.NewValues("WeekendRate") = "" Then
-                    errorMessageLabel.Text = "You must enter a bed code"
-                    e.Cancel = True
-                    If e.NewValues("BedCode") = "" Then
-                        errorMessageLabel.Text = "You must enter a bed code"
-                        e.Cancel = True
-                    End If
-                End If
-            End If
+        End If
+        If e.NewValues("BedCode") = "" Then
+            errorMessageLabel.Text = "You must enter a bed code"
+            errorMessageLabel.Visible = True
+            e.Cancel = True
+        End If
+        If e.NewValues("WeekendRate") = "" Then
+            errorMessageLabel.Text = "You must enter a weekend rate"
+            errorMessageLabel.Visible = True
+            e.Cancel = True
+        End If
+        If e.NewValues("BedCode") = "" Then
+            errorMessageLabel.Text = "You must enter a bed code"
+            e.Cancel = True
         End If
     End Sub
 

@@ -109,10 +109,14 @@ Public Class DefaultPageTests
     End Sub
 
     <Fact>
-    Public Sub EmptiedBedTypeCancelsTheUpdateEvenAfterASuccessfulInsert()
+    Public Sub EmptiedFieldCancelsTheUpdateEvenAfterASuccessfulInsert()
         Insert("ZC", "Zed", "10.00")
         Choose("ZC")
         Click("Edit")
+        Click("Update", "ZC", "Zed", "")
+        Assert.Equal("You must enter a weekend rate", Message())
+        Click("Update", "", "Zed", "12.00")
+        Assert.Equal("You must enter a bed code", Message())
         Click("Update", "ZC", "", "12.00")
         Assert.Equal("You must enter a bed type", Message())
         Open()
