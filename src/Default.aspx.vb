@@ -40,7 +40,7 @@ Partial Public Class _Default
             ByVal e As System.Web.UI.WebControls.DetailsViewInsertedEventArgs) _
         Handles DetailsView1.ItemInserted
         DropDownList1.DataBind()
-        ' The data source may ignore the flag that SqlDataSource1_Inserted1 sets; this keeps the error page away.
+        ' The data source may ignore the flag that SqlDataSource1_Inserted sets; this keeps the error page away.
         e.ExceptionHandled = e.Exception IsNot Nothing
     End Sub
 
@@ -120,7 +120,7 @@ Partial Public Class _Default
         End If
     End Sub
 
-    Private Sub SqlDataSource1_Inserted1(ByVal sender As Object, _
+    Private Sub SqlDataSource1_Inserted(ByVal sender As Object, _
             ByVal e As System.Web.UI.WebControls.SqlDataSourceStatusEventArgs) _
         Handles SqlDataSource1.Inserted
         If e.Exception Is Nothing Then
