@@ -21,7 +21,7 @@ Partial Public Class _Default
         DetailsView1.PageIndex = DropDownList1.SelectedIndex
     End Sub
 
-#Region "Stop animation"
+#Region "Refresh DropDownList"
 
     'When and enter or delete command is
     'used it refreshes the dropdownlist so it stays current with the database
@@ -101,7 +101,7 @@ Partial Public Class _Default
 
 #Region "Display Error Message"
     'Displays an error if something goes wrong during the 
-    '"Deleting,Inserting or Updating" animation.
+    '"Deleting,Inserting or Updating" command.
     Private Sub SqlDataSource1_Deleted(ByVal sender As Object, _
             ByVal e As System.Web.UI.WebControls.SqlDataSourceStatusEventArgs) _
         Handles SqlDataSource1.Deleted
